@@ -223,8 +223,8 @@ Public Class ApiHelper
             bitImg.CacheOption = BitmapCacheOption.OnLoad ' avoid locking the file
             bitImg.CreateOptions = BitmapCreateOptions.IgnoreImageCache ' skip all cache
 
-            ' mi.Url is appended to a fixed host, so it is expected to be a host-relative path.
-            Dim tmpPath As String = "http://api.synoria.com" & mi.Url
+            ' mi.Url is appended to the configured map-image host, so it is expected to be a host-relative path.
+            Dim tmpPath As String = My.Settings.MapImageHost & mi.Url
             bitImg.UriSource = New Uri(tmpPath)
             bitImg.EndInit()
             mi.bitImg = bitImg
@@ -314,7 +314,7 @@ Public Class ApiHelper
     Private Shared Sub BitmapImage_DownloadCompleted(sender As Object, e As EventArgs)
         MapImageDownloadFinishedCount = MapImageDownloadFinishedCount + 1
         If MapImageDownloadFinishedCount >= GlobalVars.MapImages.Count Then
-
+            GlobalVars.MapImages.ForEach(AddressOf FixBitMap)
         End If
     End Sub
 

@@ -16,6 +16,63 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(), _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("")> _
+        Public Property ProjectUniqueId() As String
+            Get
+                Return CType(Me("ProjectUniqueId"), String)
+            End Get
+            Set
+                Me("ProjectUniqueId") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(), _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("1")> _
+        Public Property BuildingId() As String
+            Get
+                Return CType(Me("BuildingId"), String)
+            End Get
+            Set
+                Me("BuildingId") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(), _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("")> _
+        Public Property KioskLocation() As String
+            Get
+                Return CType(Me("KioskLocation"), String)
+            End Get
+            Set
+                Me("KioskLocation") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(), _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("")> _
+        Public Property StartingDestNameOverride() As String
+            Get
+                Return CType(Me("StartingDestNameOverride"), String)
+            End Get
+            Set
+                Me("StartingDestNameOverride") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://localhost:8700")> _
+        Public ReadOnly Property MapImageHost() As String
+            Get
+                Return CType(Me("MapImageHost"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 
