@@ -50,8 +50,8 @@ Public Class App
     End Function
 
     Private Sub InitCrashReporter()
-        Dim destination As New crashreporting.WebReportDestination("http://synoria.example/crashreporter/report.php", "YOUR_CRASHREPORTER_API_KEY")
-        crashreporting.CrashReporter.Initialize(destination, crashreporting.ReportingPolicy.AllErrors)
+        Dim destination As New crashreporting.WebReportDestination(My.Settings.CrashReportUrl, "YOUR_CRASHREPORTER_API_KEY")
+        crashreporting.CrashReporter.Initialize(destination, crashreporting.ReportingPolicy.AlwaysSend)
 
         AddHandler crashreporting.CrashReporter.UnhandledException, AddressOf CrashReporter_UnhandledException
     End Sub

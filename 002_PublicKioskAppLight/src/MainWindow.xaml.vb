@@ -60,7 +60,7 @@ Public Class MainWindow
 
         Try
             Dim doc As New XDocument
-            doc = XDocument.Load("http://www.synoria.example/DesktopApps/KioskV2Updates.php")
+            doc = XDocument.Load(My.Settings.UpdateFeedUrl)
 
             Dim el = doc.Root.Elements(xelmName)
 
@@ -72,7 +72,7 @@ Public Class MainWindow
                 'Update available - Show message box notice
                 Dim intRequired As MessageBoxResult = MessageBoxResult.Cancel
                 If current.Required Then
-                    intRequired = Xceed.Wpf.Toolkit.MessageBox.Show("Your SynoRia™ software requires a critical update.", "SynoRia™ Kiosk - Software Update Required", Xceed.Wpf.Toolkit.MessageBoxButtonEx.OK, MessageBoxImage.Asterisk)
+                    intRequired = Xceed.Wpf.Toolkit.MessageBox.Show("Your SynoRia™ software requires a critical update.", "SynoRia™ Kiosk - Software Update Required", Xceed.Wpf.Toolkit.MessageBoxButtonEx.YesNo, MessageBoxImage.Asterisk)
                     'Auto close down app if user chooses to NOT install the required update
                     If intRequired <> Windows.MessageBoxResult.Yes Then
                         KioskGUI1.StopAllTimers()
