@@ -51,6 +51,10 @@ Namespace WayfindingApi
             MyBase.New(endpointConfigurationName)
         End Sub
         
+        Public Sub New(ByVal binding As System.ServiceModel.Channels.Binding, ByVal remoteAddress As System.ServiceModel.EndpointAddress)
+            MyBase.New(binding, remoteAddress)
+        End Sub
+        
         Public Event ConnectionTestCompleted As System.EventHandler(Of ConnectionTestCompletedEventArgs)
         
         Public Event GetGroupedDestinationsAndPoiCompleted As System.EventHandler(Of GetGroupedDestinationsAndPoiCompletedEventArgs)
