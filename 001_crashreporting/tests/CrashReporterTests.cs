@@ -25,6 +25,7 @@ namespace crashreporting.Tests
                 string body = receiver.Posts.Single();
                 Assert.Contains("apikey=KEY", body);
                 Assert.Contains("System.InvalidOperationException: kiosk failed", WebUtility.UrlDecode(body));
+                Assert.Contains("System.TimeoutException: service slow", WebUtility.UrlDecode(body));
                 Assert.Equal(0, RunIsolated(c => c.StoredReportTexts().Length));
             }
         }
@@ -58,6 +59,13 @@ namespace crashreporting.Tests
             Assert.Equal("report text", loaded.ReportText);
         }
 
+        [Fact]
+        public void ADestinationThatIsNotAnHttpAddressIsRefused()
+        {
+            Assert.Throws<ArgumentException>(() => new WebReportDestination("ftp://127.0.0.1/report", "KEY").CheckPermissions());
+            new WebReportDestination("http://127.0.0.1/report", "KEY").CheckPermissions();
+        }
+
         private static T RunIsolated<T>(Func<Case, T> run)
         {
             string dir = Path.GetDirectoryName(typeof(Case).Assembly.Location);
@@ -86,7 +94,7 @@ namespace crashreporting.Tests
                 bool raised = false;
                 CrashReporter.UnhandledException += (s, e) => raised = e.Exception.Message == "kiosk failed";
                 CrashReporter.Initialize(new WebReportDestination(url, "KEY"), policy);
-                CrashReporter.ReportException(new InvalidOperationException("kiosk failed"), alwaysShowDialog: false);
+                CrashReporter.ReportException(new InvalidOperationException("kiosk failed", new TimeoutException("service slow")), alwaysShowDialog: false);
                 return raised;
             }
 
