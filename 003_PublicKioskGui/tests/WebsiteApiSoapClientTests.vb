@@ -42,6 +42,18 @@ Public Class WebsiteApiSoapClientTests
     End Sub
 
     <Fact>
+    Public Sub BannerImagesArriveWithTheirPngData()
+        Dim done As New TaskCompletionSource(Of GetPoiImagesCompletedEventArgs)
+        AddHandler Client.GetPoiImagesCompleted, Sub(s, e) done.SetResult(e)
+        Client.GetPoiImagesAsync("demo")
+
+        Dim images As ImageEx() = Completed(done).Result
+        Assert.Equal({"banner1", "banner2"}, images.Select(Function(i) i.Name))
+        ' Each one a PNG, as the banner strip decodes it.
+        Assert.All(images, Sub(i) Assert.Equal(New Byte() {&H89, &H50, &H4E, &H47}, i.ImageData.Take(4)))
+    End Sub
+
+    <Fact>
     Public Sub APathAcrossFloorsRunsFromStartToEndThroughTheLift()
         Dim done As New TaskCompletionSource(Of GetPathCompletedEventArgs)
         AddHandler Client.GetPathCompleted, Sub(s, e) done.SetResult(e)

@@ -15,6 +15,7 @@ namespace KioskServices
     {
         private static readonly XNamespace Soap = "http://schemas.xmlsoap.org/soap/envelope/";
         private static readonly XNamespace Xsi = "http://www.w3.org/2001/XMLSchema-instance";
+        private static readonly XNamespace TypesNs = "http://api.synoria.com";
         private const string FAULT_PREFIX = "System.Web.Services.Protocols.SoapException: Server was unable to process request. ---> System.Exception: ";
 
         public static string Handle(ProjectData data, string dataDir, string requestXml, out int status)
@@ -37,11 +38,12 @@ namespace KioskServices
                         result = MapImageUrls(data.GetProject(arg("ProjectUniqueId"))).ToString();
                         break;
                     case "GetPoiImages":
+                        // The members of ImageEx are in the namespace of its type, not of the operation.
                         result = data.GetProject(arg("ProjectUniqueId")).poiImages.Select(image => new XElement(ns + "ImageEx",
-                            new XElement(ns + "Name", System.IO.Path.GetFileNameWithoutExtension(image)),
-                            new XElement(ns + "ImageName", image),
-                            new XElement(ns + "ImagePath", "/poi/" + image),
-                            new XElement(ns + "ImageData", Convert.ToBase64String(File.ReadAllBytes(System.IO.Path.Combine(dataDir, image)))))).ToList();
+                            new XElement(TypesNs + "Name", System.IO.Path.GetFileNameWithoutExtension(image)),
+                            new XElement(TypesNs + "ImageName", image),
+                            new XElement(TypesNs + "ImagePath", image),
+                            new XElement(TypesNs + "ImageData", Convert.ToBase64String(File.ReadAllBytes(System.IO.Path.Combine(dataDir, image)))))).ToList();
                         break;
                     case "GetPath":
                         result = Route(data.GetProject(arg("ProjectUniqueId")), int.Parse(arg("StartFloor")), arg("StartLocation"),
