@@ -38,6 +38,8 @@ Public Class KioskGUI
         Instance = Me
         AddHandler ApiHelper.Api.ConnectionTestCompleted, AddressOf Api_ConnectionTestCompleted
         AddHandler ApiHelper.Api.GetPoiImagesCompleted, AddressOf Api_GetPoiImagesCompleted
+        AddHandler ApiHelper.Api.GetMapImageUrlsCompleted, AddressOf Api_GetMapImageUrlsCompleted
+        AddHandler ApiHelper.Api.GetGroupedDestinationsAndPoiCompleted, AddressOf Api_GetGroupedDestinationsAndPoiCompleted
     End Sub
 
     ''' <summary>
@@ -103,7 +105,8 @@ Public Class KioskGUI
     End Sub
 
     ''' <summary>
-    ''' The keyboard's Return searches, or, while a project is asked for, stores the project id and reloads.
+    ''' The keyboard's Return searches, or, while a project is asked for, stores the project id and reloads; the
+    ''' prompt stays until that project's destinations have loaded.
     ''' </summary>
     Private Sub Osk_OnSubmit(Query As String) Handles Osk.OnSubmit
         If Not IsChangingProject Then
@@ -111,9 +114,6 @@ Public Class KioskGUI
             Exit Sub
         End If
         If Query.Trim.Length = 0 Then Exit Sub
-        IsChangingProject = False
-        txtPrompt.Text = "Search:"
-        Osk.EnterBtnText = "Search"
         Osk.Reset()
         ' A new project's kiosk location is picked anew.
         My.Settings.ProjectUniqueId = Query.Trim
@@ -163,6 +163,25 @@ Public Class KioskGUI
         Osk.Reset()
         txtPrompt.Text = "Enter a project id:"
         Osk.EnterBtnText = "Set Project"
+    End Sub
+
+    ''' <summary>
+    ''' ApiHelper's handler runs first: once it has filled the groups, the project has loaded and the keyboard searches.
+    ''' </summary>
+    Private Sub Api_GetGroupedDestinationsAndPoiCompleted(sender As Object, e As GetGroupedDestinationsAndPoiCompletedEventArgs)
+        If Not IsChangingProject OrElse Not IsNothing(e.Error) OrElse ApiVars.Groups.Count = 0 Then Exit Sub
+        IsChangingProject = False
+        txtPrompt.Text = "Search:"
+        Osk.EnterBtnText = "Search"
+    End Sub
+
+    ''' <summary>
+    ''' Rows made before the map list arrived show their floor names once it has.
+    ''' </summary>
+    Private Sub Api_GetMapImageUrlsCompleted(sender As Object, e As GetMapImageUrlsCompletedEventArgs)
+        If Not IsNothing(e.Error) Then Exit Sub
+        DestList.DataGrid1.Items.Refresh()
+        lstKioskSelector.Items.Refresh()
     End Sub
 
     ''' <summary>
@@ -288,6 +307,7 @@ Public Class KioskGUI
     ''' </summary>
     Public Sub ShowTimedMessageBox(ByVal Text As String, ByVal Icon As MessageBoxImage, ByVal Buttons As MessageBoxButtonEx, ByVal DefaultResult As MessageBoxResult,
                                    ByVal Seconds As Integer, ByVal OnClosed As Action(Of MessageBoxResult), ByVal Caption As String)
+        HideBusy()   ' after an error answer nothing else may hide it
         txtMessageCaption.Text = Caption
         txtMessageCaption.Foreground = If(Icon = MessageBoxImage.Error, Brushes.DarkRed, Brushes.Black)
         txtMessage.Text = Text
