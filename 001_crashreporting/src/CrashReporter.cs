@@ -432,7 +432,8 @@ namespace crashreporting
                 else
                 {
                     RaiseUnhandledExceptionEvent(report);
-                    m_reportingPolicyPrompt.ShowPrompt(report, errorDesc, isModal: false, callback: send => { if (send) SendReport(report); });
+                    // An unhandled exception ends the program once this returns, so its prompt is answered first.
+                    m_reportingPolicyPrompt.ShowPrompt(report, errorDesc, isModal: isUnhandledException, callback: send => { if (send) SendReport(report); });
                 }
             }
             else
@@ -636,6 +637,10 @@ namespace crashreporting
                         else
                             CrashReporter.LogInfo("Successfully sent crash report: " + reportFile.Name);
                     }
+
+                    // Only the reports that failed are tried again.
+                    m_unsentReports.Clear();
+                    m_unsentReports.AddRange(resendFail);
                 }
                 else
                 {
