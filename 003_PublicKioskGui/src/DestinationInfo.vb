@@ -176,7 +176,7 @@ Class DestinationInfoEqualityComparer
     End Function
 
     Public Overloads Function GetHashCode(di As DestinationInfo) As Integer Implements IEqualityComparer(Of DestinationInfo).GetHashCode
-        Dim temp As String = di.name & di.x & di.y & di.FloorNumber & di.GroupName
+        Dim temp As String = di.name & di.x & di.y & di.FloorNumber
         Return temp.GetHashCode
     End Function
 End Class
