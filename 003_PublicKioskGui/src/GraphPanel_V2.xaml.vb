@@ -160,13 +160,13 @@ Public Class GraphPanel_V2
 
 #Region "Set Balloon Positions"
     ''' <summary>
-    ''' Runs only once the start callout is loaded and both callouts have rendered geometry.
+    ''' Runs only once both callouts are loaded and have rendered geometry.
     ''' Otherwise it schedules itself again through a fresh worker and returns, and this repeats
     ''' every 50 ms until the callouts are ready.
     ''' </summary>
     Private Sub SetBalloonPositions()
         'do this if we can, if not now, start a pending call in a thread to keep retrying
-        If Not Me.MapBalloonStart.IsLoaded OrElse IsNothing(Me.MapBalloonStart.RenderedGeometry) OrElse Not Me.MapBalloonStart.IsLoaded OrElse IsNothing(Me.MapBalloonEnd.RenderedGeometry) Then
+        If Not Me.MapBalloonStart.IsLoaded OrElse IsNothing(Me.MapBalloonStart.RenderedGeometry) OrElse Not Me.MapBalloonEnd.IsLoaded OrElse IsNothing(Me.MapBalloonEnd.RenderedGeometry) Then
             ' A new worker each time means a retry never calls RunWorkerAsync on a worker that is
             ' still busy, which would throw. Because the field is WithEvents, assigning it moves
             ' the DoWork and RunWorkerCompleted handlers to the new instance.
@@ -550,8 +550,8 @@ Public Class GraphPanel_V2
             Dim pnt As New Point(ApiVars.StartingDest.x, ApiVars.StartingDest.y + GlobalVars.FloorYOffsets.Where(Function(fo) fo.FloorNumber = ApiVars.StartingDest.FloorNumber).First.offset)
             SetBalloonPosition(Me.MapBalloonStart, pnt)
         Else
-            eFlag.Visibility = Visibility.Hidden
-            Me.MapBalloonEnd.Visibility = Visibility.Hidden
+            sFlag.Visibility = Visibility.Hidden
+            Me.MapBalloonStart.Visibility = Visibility.Hidden
         End If
         If DoHideBusy Then KioskGUI.Instance.HideBusy()
     End Sub
@@ -640,7 +640,8 @@ Public Class GraphPanel_V2
                     offset = GlobalVars.tmpOffsets.Where(Function(fo) fo.FloorNumber = pntStr(2)).First.offset
                 End If
 
-                Dim offYPoint As Double = pntStr(1) + offset
+                ' The points come and go in invariant form, as Point.Parse reads them.
+                Dim offYPoint As String = (Double.Parse(pntStr(1), Globalization.CultureInfo.InvariantCulture) + offset).ToString(Globalization.CultureInfo.InvariantCulture)
                 pointsList.Add(Point.Parse(pntStr(0) & "," & offYPoint))
                 If i = 0 Then
                     sPoint = Point.Parse(pntStr(0) & "," & offYPoint)
