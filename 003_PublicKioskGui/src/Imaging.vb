@@ -20,11 +20,14 @@ Public Class Imaging
         End If
         ' Now.ToString follows the current culture, so "/" and ":" are replaced because Windows
         ' file names cannot hold them. FileMode.Create overwrites a shot taken in the same second.
+        ' An element with no size yet gives no bitmap, and then no file is written.
+        Dim bmp As BitmapSource = CreateBitmapFromVisual(RenderSource, dpiX, dpiY)
+        If IsNothing(bmp) Then Exit Sub
         fs = File.Open(folder & FileName & Now.ToString.Replace("/", "-").Replace(":", ".") & ".png", FileMode.Create)
         Try
             Dim StartNode As PngBitmapEncoder
             StartNode = New PngBitmapEncoder
-            StartNode.Frames.Add(BitmapFrame.Create(CreateBitmapFromVisual(RenderSource, dpiX, dpiY)))
+            StartNode.Frames.Add(BitmapFrame.Create(bmp))
             StartNode.Save(fs)
             fs.Close()
         Finally
@@ -77,8 +80,8 @@ Public Class Imaging
 
     ''' <summary>
     ''' Rebuilds the image at 96 dpi when its size in units falls below its pixel size or exceeds it
-    ''' by more than 2. For example, 100 pixels at 72 dpi is 133.3 units. The result is always
-    ''' re-encoded as a new PNG BitmapImage.
+    ''' by more than 2. For example, 100 pixels at 72 dpi is 133.3 units. A given image is always
+    ''' re-encoded as a new PNG BitmapImage; Nothing gives Nothing.
     ''' </summary>
     Public Shared Function FixBitMap(img As BitmapImage) As BitmapImage
         Dim rv As BitmapSource = Nothing
@@ -106,7 +109,7 @@ Public Class Imaging
                 rv = img
             End If
         End If
-        Return BitmapSourceToBitmapImage(rv)
+        Return If(IsNothing(rv), Nothing, BitmapSourceToBitmapImage(rv))
     End Function
     Private Shared Function BitmapSourceToBitmapImage(bs As BitmapSource) As BitmapImage
         Dim bitmapEncoder As PngBitmapEncoder = New PngBitmapEncoder()
