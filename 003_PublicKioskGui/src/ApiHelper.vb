@@ -211,8 +211,9 @@ Public Class ApiHelper
         ' Highest floor first. This order carries into the bitmap array that FixBitMap hands to
         ' the map panel.
         GlobalVars.MapImages = GlobalVars.MapImages.OrderByDescending(Function(mi) (mi.FloorNumber)).ToList()
-        ' Reset per load, so completions count only the images requested in this batch.
+        ' Both counts are reset per load, so completions and fixes count only the images requested in this batch.
         MapImageDownloadFinishedCount = 0
+        FixedMapCount = 0
         Dim imgs As New List(Of BitmapSource)
         For Each mi As MapImage In GlobalVars.MapImages
             Dim bitImg As New BitmapImage()
