@@ -489,11 +489,11 @@ Public Class DestListControl
         ' This code forces the datagrid cells to resize based on their content.
         colFloor.Width = DataGridLength.Auto
         ' Each assignment makes the grid measure the column again. The last one wins, so after
-        ' loading the floor column is always 1* whatever ColFloorWidth holds. The other four
+        ' loading the floor column has the width ColFloorWidth holds. The other four
         ' columns are not touched here.
         colFloor.Width = DataGridLength.SizeToCells
         colFloor.Width = DataGridLength.SizeToHeader
-        colFloor.Width = New DataGridLength(1, DataGridLengthUnitType.Star)
+        colFloor.Width = ColumnWidthModeToDataGridLength(ColFloorWidth)
 
     End Sub
 
