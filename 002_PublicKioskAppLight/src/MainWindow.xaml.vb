@@ -111,7 +111,8 @@ Public Class MainWindow
                 Return True
             End If
         Else
-            If Integer.Parse(val) > 0 Then
+            Dim number As Integer
+            If Integer.TryParse(val, number) AndAlso number > 0 Then
                 Return True
             End If
         End If
