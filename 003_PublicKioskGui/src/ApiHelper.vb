@@ -5,7 +5,6 @@ Imports Newtonsoft.Json.Linq
 Imports System.Windows.Media.Animation
 Imports System.Windows.Media.Imaging
 Imports Ab2d.Controls
-Imports XControls
 Imports Xceed.Wpf.Toolkit
 Imports System.Windows
 
@@ -27,7 +26,7 @@ Public Class ApiHelper
     Public Shared IsApiBroken As Boolean = False
     Private Shared LastApiErrorMessage As String = ""
 
-    Private Shared Sub _RENTETORWebService_GetGroupedDestinationsAndPoiCompleted(sender As Object, e As GetGroupedDestinationsAndPoiCompletedEventArgs) Handles Api.GetGroupedDestinationsAndPoiCompleted
+    Private Shared Sub Api_GetGroupedDestinationsAndPoiCompleted(sender As Object, e As GetGroupedDestinationsAndPoiCompletedEventArgs) Handles Api.GetGroupedDestinationsAndPoiCompleted
         If (Not IsNothing(e.Error)) Then
             ' A new error that contains the last recorded message is ignored, so a repeating
             ' failure does not keep reopening the same message box.
