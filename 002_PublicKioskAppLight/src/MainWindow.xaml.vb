@@ -72,7 +72,7 @@ Public Class MainWindow
                 'Update available - Show message box notice
                 Dim intRequired As MessageBoxResult = MessageBoxResult.Cancel
                 If current.Required Then
-                    intRequired = Xceed.Wpf.Toolkit.MessageBox.Show("Your SynoRia™ software requires a critical update.", "SynoRia™ Kiosk - Software Update Required", Xceed.Wpf.Toolkit.MessageBoxButtonEx.YesNo, MessageBoxImage.Asterisk)
+                    intRequired = Xceed.Wpf.Toolkit.MessageBox.Show("Your SynoRia™ software requires a critical update.", "SynoRia™ Kiosk - Software Update Required", MessageBoxButton.YesNo, MessageBoxImage.Asterisk)
                     'Auto close down app if user chooses to NOT install the required update
                     If intRequired <> Windows.MessageBoxResult.Yes Then
                         KioskGUI1.StopAllTimers()
@@ -80,7 +80,7 @@ Public Class MainWindow
                     End If
                 Else
                     'Update optional - User gets to decide to install or not
-                    intRequired = Xceed.Wpf.Toolkit.MessageBox.Show("A newer version of this application is available." + New String(vbCr, 2) + "Do you want to install this update now?", "SynoRia™ Kiosk - Software Update Available", Xceed.Wpf.Toolkit.MessageBoxButtonEx.YesNo, MessageBoxImage.Question)
+                    intRequired = Xceed.Wpf.Toolkit.MessageBox.Show("A newer version of this application is available." + New String(vbCr, 2) + "Do you want to install this update now?", "SynoRia™ Kiosk - Software Update Available", MessageBoxButton.YesNo, MessageBoxImage.Question)
                 End If
                 If intRequired = Windows.MessageBoxResult.Yes Then
                     KioskGUI1.StopAllTimers()

@@ -35,7 +35,7 @@ Public Class ApiHelper
             End If
             If e.Error.Message.ToLower.Contains("failed to load project data") Then
                 LastApiErrorMessage = "failed to load project data"
-                KioskGUI.Instance.ShowTimedMessageBox("No destinations were found for this project." + New String(vbCr, 2) + "Please Select A Different Project.", MessageBoxImage.Error, MessageBoxButtonEx.OK, MessageBoxResult.OK, 6, Nothing, "Get Destinations Error")
+                KioskGUI.Instance.ShowTimedMessageBox("No destinations were found for this project." + New String(vbCr, 2) + "Please Select A Different Project.", MessageBoxImage.Error, MessageBoxButton.OK, MessageBoxResult.OK, 6, Nothing, "Get Destinations Error")
                 KioskGUI.Instance.ForceChangeProject()
             ElseIf e.Error.Message.Contains("project is not active") Then
                 ' Strips the SOAP wrapper prefix and the server stack trace, so only the server's
@@ -45,7 +45,7 @@ Public Class ApiHelper
                     s = s.Substring(0, s.IndexOf("at MidetorAPI.WebsiteApi") - 1).Trim()
                 End If
                 LastApiErrorMessage = s
-                KioskGUI.Instance.ShowTimedMessageBox("ERROR.  This project is not active." + New String(vbCr, 2) + "Please log into your account at http://www.synoria.com for further details.", MessageBoxImage.Error, MessageBoxButtonEx.OK, MessageBoxResult.OK, 6, Nothing, "Get Destinations Error")
+                KioskGUI.Instance.ShowTimedMessageBox("ERROR.  This project is not active." + New String(vbCr, 2) + "Please log into your account at http://www.synoria.com for further details.", MessageBoxImage.Error, MessageBoxButton.OK, MessageBoxResult.OK, 6, Nothing, "Get Destinations Error")
                 KioskGUI.Instance.ForceChangeProject()
             Else
                 Dim s As String = e.Error.Message.Replace("System.Web.Services.Protocols.SoapException: Server was unable to process request. ---> System.Exception: ", "")
@@ -53,7 +53,7 @@ Public Class ApiHelper
                     s = s.Substring(0, s.IndexOf("at MidetorAPI.WebsiteApi") - 1).Trim()
                 End If
                 LastApiErrorMessage = s
-                KioskGUI.Instance.ShowTimedMessageBox(s, MessageBoxImage.Error, MessageBoxButtonEx.OK, MessageBoxResult.OK, 6, Nothing, "Get Destinations Error")
+                KioskGUI.Instance.ShowTimedMessageBox(s, MessageBoxImage.Error, MessageBoxButton.OK, MessageBoxResult.OK, 6, Nothing, "Get Destinations Error")
             End If
             ' Banners are refreshed on every error branch as well as after a successful load.
             KioskGUI.Instance.SetRotatingBanners()
@@ -120,7 +120,7 @@ Public Class ApiHelper
         ' This check runs before "All Destinations" is added, so only real groups count toward an
         ' empty project.
         If ApiVars.Groups.SelectMany(Function(dg) dg.Dests).Count = 0 Then
-            Xceed.Wpf.Toolkit.MessageBox.Show("No destinations were found for this project." + New String(vbCr, 2) + "Please Select A Different Project.", "Get Destinations Error", MessageBoxButtonEx.OK, MessageBoxImage.Error)
+            Xceed.Wpf.Toolkit.MessageBox.Show("No destinations were found for this project." + New String(vbCr, 2) + "Please Select A Different Project.", "Get Destinations Error", MessageBoxButton.OK, MessageBoxImage.Error)
             KioskGUI.Instance.ForceChangeProject()
             KioskGUI.Instance.SetRotatingBanners()
             Exit Sub
@@ -192,7 +192,7 @@ Public Class ApiHelper
                     s = s.Substring(0, s.IndexOf("at MidetorAPI.WebsiteApi") - 1).Trim()
                 End If
                 LastApiErrorMessage = s
-                KioskGUI.Instance.ShowTimedMessageBox("ERROR.  This project is not active." + New String(vbCr, 2) + "Please log into your account at http://www.synoria.com for further details.", MessageBoxImage.Error, MessageBoxButtonEx.OK, MessageBoxResult.OK, 6, Nothing, "Get Map Images Error")
+                KioskGUI.Instance.ShowTimedMessageBox("ERROR.  This project is not active." + New String(vbCr, 2) + "Please log into your account at http://www.synoria.com for further details.", MessageBoxImage.Error, MessageBoxButton.OK, MessageBoxResult.OK, 6, Nothing, "Get Map Images Error")
                 KioskGUI.Instance.ForceChangeProject()
             Else
                 Dim s As String = e.Error.Message.Replace("System.Web.Services.Protocols.SoapException: Server was unable to process request. ---> System.Exception: ", "")
@@ -200,7 +200,7 @@ Public Class ApiHelper
                     s = s.Substring(0, s.IndexOf("at MidetorAPI.WebsiteApi") - 1).Trim()
                 End If
                 LastApiErrorMessage = s
-                KioskGUI.Instance.ShowTimedMessageBox("GetPath Error:" + New String(vbCr, 2) + s, MessageBoxImage.Error, MessageBoxButtonEx.OK, MessageBoxResult.OK, 6, Nothing, "Get Map Images Error")
+                KioskGUI.Instance.ShowTimedMessageBox("GetPath Error:" + New String(vbCr, 2) + s, MessageBoxImage.Error, MessageBoxButton.OK, MessageBoxResult.OK, 6, Nothing, "Get Map Images Error")
             End If
             Exit Sub
         End If
@@ -241,7 +241,7 @@ Public Class ApiHelper
             ' The busy indicator is cleared on both the error and success paths.
             KioskGUI.Instance.HideBusy()
             If e.Error.Message.ToLower.Contains("path not found") Then
-                KioskGUI.Instance.ShowTimedMessageBox("Path Not Found!", MessageBoxImage.Asterisk, MessageBoxButtonEx.OK, MessageBoxResult.OK, 6, Nothing, "SynoRia Kiosk Application")
+                KioskGUI.Instance.ShowTimedMessageBox("Path Not Found!", MessageBoxImage.Asterisk, MessageBoxButton.OK, MessageBoxResult.OK, 6, Nothing, "SynoRia Kiosk Application")
             Else
                 Dim s As String = e.Error.Message.Replace("System.Web.Services.Protocols.SoapException: Server was unable to process request. ---> System.Exception: ", "")
                 ' Unlike the other handlers, the trace is cut here only when it comes from
@@ -249,7 +249,7 @@ Public Class ApiHelper
                 If s.Contains("at MidetorAPI.WebsiteApi.GetPath(") Then
                     s = s.Substring(0, s.IndexOf("at MidetorAPI.WebsiteApi") - 1).Trim()
                 End If
-                KioskGUI.Instance.ShowTimedMessageBox("GetPath Error:" + New String(vbCr, 2) + s, MessageBoxImage.Asterisk, MessageBoxButtonEx.OK, MessageBoxResult.OK, 6, Nothing, "SynoRia Kiosk Application")
+                KioskGUI.Instance.ShowTimedMessageBox("GetPath Error:" + New String(vbCr, 2) + s, MessageBoxImage.Asterisk, MessageBoxButton.OK, MessageBoxResult.OK, 6, Nothing, "SynoRia Kiosk Application")
             End If
 
             ' This needs an offset entry for the destination's floor, because First throws when

@@ -4,7 +4,6 @@ Imports System.Windows.Input
 Imports System.Windows.Media.Imaging
 Imports System.Windows.Threading
 Imports PublicKioskGui.WayfindingApi
-Imports Xceed.Wpf.Toolkit
 
 ''' <summary>
 ''' The kiosk screen: the map panel with the directions list, the destination grid with the on-screen keyboard that
@@ -305,14 +304,14 @@ Public Class KioskGUI
     ''' <summary>
     ''' Shows a message that closes itself after Seconds with DefaultResult; OnClosed, if given, gets the result.
     ''' </summary>
-    Public Sub ShowTimedMessageBox(ByVal Text As String, ByVal Icon As MessageBoxImage, ByVal Buttons As MessageBoxButtonEx, ByVal DefaultResult As MessageBoxResult,
+    Public Sub ShowTimedMessageBox(ByVal Text As String, ByVal Icon As MessageBoxImage, ByVal Buttons As MessageBoxButton, ByVal DefaultResult As MessageBoxResult,
                                    ByVal Seconds As Integer, ByVal OnClosed As Action(Of MessageBoxResult), ByVal Caption As String)
         HideBusy()   ' after an error answer nothing else may hide it
         txtMessageCaption.Text = Caption
         txtMessageCaption.Foreground = If(Icon = MessageBoxImage.Error, Brushes.DarkRed, Brushes.Black)
         txtMessage.Text = Text
         MessageButtons.Children.Clear()
-        If Buttons = MessageBoxButtonEx.YesNo Then
+        If Buttons = MessageBoxButton.YesNo Then
             AddMessageButton("Yes", MessageBoxResult.Yes)
             AddMessageButton("No", MessageBoxResult.No)
         Else

@@ -3,20 +3,11 @@ using System.Windows;
 
 namespace Xceed.Wpf.Toolkit
 {
-    /// <summary>
-    /// The buttons of a message box; the values are those of WPF's MessageBoxButton.
-    /// </summary>
-    public enum MessageBoxButtonEx
-    {
-        OK = MessageBoxButton.OK,
-        YesNo = MessageBoxButton.YesNo
-    }
-
     public static class MessageBox
     {
-        public static MessageBoxResult Show(string messageText, string caption, MessageBoxButtonEx button, MessageBoxImage icon)
+        public static MessageBoxResult Show(string messageText, string caption, MessageBoxButton button, MessageBoxImage icon)
         {
-            return System.Windows.MessageBox.Show(messageText, caption, (MessageBoxButton)button, icon);
+            return System.Windows.MessageBox.Show(messageText, caption, button, icon);
         }
     }
 }
