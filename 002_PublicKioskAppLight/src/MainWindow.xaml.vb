@@ -59,8 +59,7 @@ Public Class MainWindow
         Dim found As Boolean = False
 
         Try
-            Dim doc As New XDocument
-            doc = XDocument.Load(My.Settings.UpdateFeedUrl)
+            Dim doc As XDocument = XDocument.Load(My.Settings.UpdateFeedUrl)
 
             Dim el = doc.Root.Elements(xelmName)
 
@@ -70,19 +69,19 @@ Public Class MainWindow
 
             If running.AppVersion < current.AppVersion Then
                 'Update available - Show message box notice
-                Dim intRequired As MessageBoxResult = MessageBoxResult.Cancel
+                Dim answer As MessageBoxResult = MessageBoxResult.Cancel
                 If current.Required Then
-                    intRequired = Xceed.Wpf.Toolkit.MessageBox.Show("Your SynoRia™ software requires a critical update.", "SynoRia™ Kiosk - Software Update Required", MessageBoxButton.YesNo, MessageBoxImage.Asterisk)
+                    answer = Xceed.Wpf.Toolkit.MessageBox.Show("Your SynoRia™ software requires a critical update.", "SynoRia™ Kiosk - Software Update Required", MessageBoxButton.YesNo, MessageBoxImage.Asterisk)
                     'Auto close down app if user chooses to NOT install the required update
-                    If intRequired <> Windows.MessageBoxResult.Yes Then
+                    If answer <> Windows.MessageBoxResult.Yes Then
                         KioskGUI1.StopAllTimers()
                         Me.Close()
                     End If
                 Else
                     'Update optional - User gets to decide to install or not
-                    intRequired = Xceed.Wpf.Toolkit.MessageBox.Show("A newer version of this application is available." + New String(vbCr, 2) + "Do you want to install this update now?", "SynoRia™ Kiosk - Software Update Available", MessageBoxButton.YesNo, MessageBoxImage.Question)
+                    answer = Xceed.Wpf.Toolkit.MessageBox.Show("A newer version of this application is available." + New String(vbCr, 2) + "Do you want to install this update now?", "SynoRia™ Kiosk - Software Update Available", MessageBoxButton.YesNo, MessageBoxImage.Question)
                 End If
-                If intRequired = Windows.MessageBoxResult.Yes Then
+                If answer = Windows.MessageBoxResult.Yes Then
                     KioskGUI1.StopAllTimers()
                     tmrUpdateCheck.Stop()
                     Application.Current.Dispatcher.BeginInvoke(New OneVarDelegate(AddressOf OpenDownloader), current.Url)
@@ -99,8 +98,8 @@ Public Class MainWindow
     Delegate Sub OneVarDelegate(obj As Object)
 
     Public Sub OpenDownloader(URL As String)
-        Dim uri As New DownloadUpdateWindow(URL)
-        uri.Show()
+        Dim downloader As New DownloadUpdateWindow(URL)
+        downloader.Show()
         Instance.Close()
     End Sub
 
