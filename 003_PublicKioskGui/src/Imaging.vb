@@ -25,10 +25,9 @@ Public Class Imaging
         If IsNothing(bmp) Then Exit Sub
         fs = File.Open(folder & FileName & Now.ToString.Replace("/", "-").Replace(":", ".") & ".png", FileMode.Create)
         Try
-            Dim StartNode As PngBitmapEncoder
-            StartNode = New PngBitmapEncoder
-            StartNode.Frames.Add(BitmapFrame.Create(bmp))
-            StartNode.Save(fs)
+            Dim encoder As New PngBitmapEncoder
+            encoder.Frames.Add(BitmapFrame.Create(bmp))
+            encoder.Save(fs)
             fs.Close()
         Finally
             fs.Dispose()
