@@ -213,7 +213,6 @@ Public Class ApiHelper
         ' Both counts are reset per load, so completions and fixes count only the images requested in this batch.
         MapImageDownloadFinishedCount = 0
         FixedMapCount = 0
-        Dim imgs As New List(Of BitmapSource)
         For Each mi As MapImage In GlobalVars.MapImages
             Dim bitImg As New BitmapImage()
             bitImg.BeginInit()
@@ -230,7 +229,6 @@ Public Class ApiHelper
             mi.bitImg = bitImg
             AddHandler bitImg.DownloadCompleted, AddressOf BitmapImage_DownloadCompleted
             AddHandler bitImg.DownloadFailed, AddressOf BitmapImage_DownloadFailed
-            imgs.Add(bitImg)
         Next
     End Sub
 
@@ -264,7 +262,6 @@ Public Class ApiHelper
 
         Dim tmpPathPoints As New List(Of String)
         Dim tmpDirStrs As New List(Of DirectionTextLine)
-        Dim tmpFloorPaths As New List(Of PublicKioskGui.WayfindingApi.FloorPathInfo)
         Dim tmpResults = e.Result
         ' The result mixes types. String arrays are skipped, direction texts become list lines,
         ' and floor path nodes are joined in the order they arrive.

@@ -190,9 +190,7 @@ Class DoubleToGridLengthConverter
     Public Function Convert(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
         ' The value must be a boxed Double. DirectCast throws for an Integer or a Single.
         Dim doubleValue = DirectCast(value, Double)
-        Dim stringValue = ""
-        Dim rv = New GridLength(doubleValue, GridUnitType.Pixel)
-        Return rv
+        Return New GridLength(doubleValue, GridUnitType.Pixel)
     End Function
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack
@@ -214,8 +212,7 @@ Class ColumnWidthModeToDataGridLengthConverter
         ElseIf cwmValue = ColumnWidthMode.SizeToHeader Then
             Return DataGridLength.SizeToHeader
         Else
-            Dim rv = New DataGridLength(1, Windows.Controls.DataGridLengthUnitType.Star)
-            Return rv
+            Return New DataGridLength(1, Windows.Controls.DataGridLengthUnitType.Star)
         End If
     End Function
 

@@ -420,8 +420,7 @@ Public Class DestListControl
                 Return DataGridLength.SizeToHeader
             Case Else
                 ' The weight is always 1, so no proportional column can be wider than another.
-                Dim d As New DataGridLength(1, DataGridLengthUnitType.Star)
-                Return d
+                Return New DataGridLength(1, DataGridLengthUnitType.Star)
         End Select
     End Function
 

@@ -176,7 +176,6 @@ Class DestinationInfoEqualityComparer
     End Function
 
     Public Overloads Function GetHashCode(di As DestinationInfo) As Integer Implements IEqualityComparer(Of DestinationInfo).GetHashCode
-        Dim temp As String = di.name & di.x & di.y & di.FloorNumber
-        Return temp.GetHashCode
+        Return (di.name & di.x & di.y & di.FloorNumber).GetHashCode
     End Function
 End Class

@@ -605,8 +605,6 @@ Public Class GraphPanel_V2
 
     Public Sub UpdatePathLineColors()
 
-        Dim m1 As Visibility = PathLine.Visibility, m2 As Visibility = Me.PathLineStripe.Visibility, p1 As Double = Me.PathLine.StrokeThickness, p2 As Double = Me.PathLineStripe.StrokeThickness
-
         Me.PathLine.Stroke = New SolidColorBrush(GlobalVars.PathLineStroke)
         Me.PathLineStripe.Stroke = New SolidColorBrush(GlobalVars.PathLineFill)
 
