@@ -21,10 +21,9 @@ Public Module GlobalVars
     Public MapImages As New List(Of MapImage)()
 
     ''' <summary>
-    ''' Each floor's Y offset in the stacked maps; the path code reads the same list under both names.
+    ''' Each floor's Y offset in the stacked maps.
     ''' </summary>
     Public FloorYOffsets As New List(Of FloorOffset)()
-    Public tmpOffsets As List(Of FloorOffset) = FloorYOffsets
 
     Public PathLineStroke As Color = Colors.Red
     Public PathLineFill As Color = Colors.White
@@ -43,7 +42,6 @@ Public Module GlobalVars
             top += height
         Next
         FloorYOffsets = offsets
-        tmpOffsets = offsets
     End Sub
 
     ''' <summary>

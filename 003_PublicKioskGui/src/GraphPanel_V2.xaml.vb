@@ -611,7 +611,7 @@ Public Class GraphPanel_V2
     End Sub
     ''' <summary>
     ''' Each entry has the form "{x;y;floor}", and entries with fewer than three parts are skipped.
-    ''' The floor's Y offset is added only when tmpOffsets has exactly one entry for it, otherwise
+    ''' The floor's Y offset is added only when FloorYOffsets has exactly one entry for it, otherwise
     ''' 0. "{250;80;2}" with an offset of 1200 becomes (250, 1280).
     ''' </summary>
     Public Sub ShowPath(Chemin As String(), Optional doShowPath As Boolean = True)
@@ -634,8 +634,8 @@ Public Class GraphPanel_V2
 
                 Dim offset As Double = 0
 
-                If GlobalVars.tmpOffsets.Where(Function(fo) fo.FloorNumber = pntStr(2)).Count = 1 Then
-                    offset = GlobalVars.tmpOffsets.Where(Function(fo) fo.FloorNumber = pntStr(2)).First.offset
+                If GlobalVars.FloorYOffsets.Where(Function(fo) fo.FloorNumber = pntStr(2)).Count = 1 Then
+                    offset = GlobalVars.FloorYOffsets.Where(Function(fo) fo.FloorNumber = pntStr(2)).First.offset
                 End If
 
                 ' The points come and go in invariant form, as Point.Parse reads them.
